@@ -1,0 +1,7 @@
+Option Strict On
+Option Explicit On
+
+Namespace Prototype
+Partial Public Class editProfile
+End Class
+End Namespace
