@@ -1,8 +1,4 @@
-using Prototype.Components.Axes;
-using Prototype.Components.Sphere;
-using Prototype.Components.ToolBarButtons;
 using Prototype.Components.Timeline;
-using Prototype.Customizations.Controls;
 using System;
 using System.Collections.Generic;
 using System.Globalization;

@@ -53,7 +53,7 @@ namespace Prototype.Components.SceneExplorer
         /// </summary>
         private void click_Item(object sender, RoutedEventArgs e) {
             TreeViewItem item = sender as TreeViewItem;
-            (((((Parent as Grid).Parent as Grid).Parent as Grid).Parent as MainWindow).SelectObject(item.Header.ToString().Split(' ')[0]));
+            ((((Parent as Grid).Parent as Grid).Parent as Grid).Parent as MainWindow).SelectObject(item.Header.ToString().Split(' ')[0]);
         }
 
         private void click_filter(object sender, RoutedEventArgs e) {
