@@ -79,10 +79,10 @@ Public Class Details
                 cmdstring4.Parameters.AddWithValue("@f2", TagId)
                 cmdstring4.ExecuteNonQuery()
             Next
-
-            dbconn.Close()
-            Response.Redirect("details.aspx?ID=" + Request.Params("ID"))
         End If
+
+        dbconn.Close()
+        Response.Redirect("details.aspx?ID=" + Request.Params("ID"))
     End Sub
 End Class
 End Namespace

@@ -1,0 +1,1 @@
+<%@ Application Language="VB" Codebehind="Global.asax.vb" Inherits="Prototype.Global_asax" %>
