@@ -33,7 +33,7 @@ namespace Prototype.Views
 
             ItemTemplate = new DataTemplate(typeof(CustomViewCell));
 
-            SetBinding(ItemsSourceProperty, nameof(Items));
+            this.SetBinding(ItemsSourceProperty, nameof(Items));
 
             Load();
         }
