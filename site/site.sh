@@ -51,8 +51,10 @@ http {
 }
 CONF
 
-    (cd "$src" && TMPDIR=$run/tmp MONO_IOMAP=all setsid fastcgi-mono-server4 /applications=/:"$src" \
-        /socket=tcp:127.0.0.1:$fcgi_port > "$run/mono.log" 2>&1 < /dev/null & echo $! > "$run/mono.pid")
+    cd "$src"
+    TMPDIR=$run/tmp MONO_IOMAP=all setsid fastcgi-mono-server4 /applications=/:"$src" \
+        /socket=tcp:127.0.0.1:$fcgi_port > "$run/mono.log" 2>&1 < /dev/null &
+    echo $! > "$run/mono.pid"
     setsid nginx -p "$run" -e "$run/nginx-error.log" -c "$run/nginx.conf" > "$run/nginx.log" 2>&1 < /dev/null &
 
     # The first request compiles the pages, which takes a while.
