@@ -25,9 +25,11 @@ public static class Program
     /// <summary>Each call of TemplatedItems[i] makes a new cell, so each is made once and kept.</summary>
     public static List<ViewCell> Realise(FormsApp app)
     {
-        var list = (CustomCollectionView)((StackLayout)((ContentPage)app.MainPage).Content).Children[0];
+        var list = ListOf(app);
         return Enumerable.Range(0, list.Items.Count).Select(i => (ViewCell)list.TemplatedItems[i]).ToList();
     }
+
+    public static CustomCollectionView ListOf(FormsApp app) => (CustomCollectionView)((StackLayout)((ContentPage)app.MainPage).Content).Children[0];
 
     public static PostView PostOf(ViewCell cell) => (PostView)((StackLayout)((CustomView)cell.View).Content).Children[0];
 

@@ -5,7 +5,6 @@ using Xamarin.Forms;
 using Xunit;
 
 using Prototype.Models;
-using Prototype.Views;
 
 // The page as the example realises it: the stand-in platform, the Application, the cells.
 public class PostListTests
@@ -33,8 +32,7 @@ public class PostListTests
     public async Task RecycledCellBoundToAnotherPostShowsThatPost()
     {
         var app = Program.Start();
-        var list = (CustomCollectionView)((StackLayout)((ContentPage)app.MainPage).Content).Children[0];
-        Assert.Equal(ListViewCachingStrategy.RecycleElement, list.CachingStrategy);
+        Assert.Equal(ListViewCachingStrategy.RecycleElement, Program.ListOf(app).CachingStrategy);
         var cell = Program.Realise(app).First();
         var post = Program.PostOf(cell);
 
