@@ -42,15 +42,20 @@ Public Class AddBook
         dbcommand.Parameters.AddWithValue("@f2", TB_Author.Text)
         dbcommand.Parameters.AddWithValue("@f3", TB_Year.Text)
         dbcommand.Parameters.AddWithValue("@f4", TB_Series.Text)
-        dbcommand.Parameters.AddWithValue("@f5", "pictures/" + newFileName)
+        dbcommand.Parameters.AddWithValue("@f5", If(f_picture.HasFile, "pictures/" + newFileName, ""))
         dbcommand.Parameters.AddWithValue("@f6", TB_Desc.Text)
         dbcommand.Parameters.AddWithValue("@f7", rbl_stars.SelectedValue)
         dbcommand.Parameters.AddWithValue("@f8", TB_MainCh.Text)
-        dbcommand.Parameters.AddWithValue("@f9", Int32.Parse(TB_Pages.Text))
+        Dim pages As Integer
+        dbcommand.Parameters.AddWithValue("@f9", If(Int32.TryParse(TB_Pages.Text, pages), CObj(pages), DBNull.Value))
         dbcommand.Parameters.AddWithValue("@f10", TB_WikiLink.Text)
 
         dbconn.Open()
-        dbcommand.ExecuteNonQuery()
+        Try
+            dbcommand.ExecuteNonQuery()
+        Finally
+            dbconn.Close()
+        End Try
 
         Response.Redirect("confirmation.aspx")
 

@@ -29,8 +29,11 @@ Public Class Details
         dbcommand.Parameters.AddWithValue("@f3", TB_Comment.Text)
 
         dbconn.Open()
-        dbcommand.ExecuteNonQuery()
-        dbconn.Close()
+        Try
+            dbcommand.ExecuteNonQuery()
+        Finally
+            dbconn.Close()
+        End Try
         Response.Redirect("details.aspx?ID=" + Request.Params("ID"))
 
     End Sub
@@ -45,43 +48,46 @@ Public Class Details
         'command object
         Dim dbcommand As OleDbCommand
         dbconn.Open()
-        For Each Item As ListItem In CheckBoxList1.Items
-            If Item.Selected Then
-                dbcommand = New OleDbCommand(cmdstring, dbconn)
-                dbcommand.CommandType = Data.CommandType.Text
+        Try
+            For Each Item As ListItem In CheckBoxList1.Items
+                If Item.Selected Then
+                    dbcommand = New OleDbCommand(cmdstring, dbconn)
+                    dbcommand.CommandType = Data.CommandType.Text
 
-                'parameters
-                dbcommand.Parameters.AddWithValue("@f1", Request.Params("ID"))
-                dbcommand.Parameters.AddWithValue("@f2", CStr(Item.Value))
-                dbcommand.ExecuteNonQuery()
-            End If
+                    'parameters
+                    dbcommand.Parameters.AddWithValue("@f1", Request.Params("ID"))
+                    dbcommand.Parameters.AddWithValue("@f2", CStr(Item.Value))
+                    dbcommand.ExecuteNonQuery()
+                End If
 
-        Next
-        Dim tagA As String()
-        If TextBox1.Text = "" Then
-            'do nothing
-        Else
-            tagA = TextBox1.Text.Split(",")
-            For Each tags As String In tagA
-                Dim cmdstring2 As String = "INSERT INTO BookTag(Tag) Values (@f1)"
-                Dim cmdstring3 As OleDbCommand = New OleDbCommand(cmdstring2, dbconn)
-                cmdstring3.CommandType = Data.CommandType.Text
-                cmdstring3.Parameters.AddWithValue("@f1", tags)
-                cmdstring3.ExecuteNonQuery()
-
-                Dim cmdstring6 As OleDbCommand = New OleDbCommand("Select Top 1 ID from bookTag ORDER BY ID Desc", dbconn)
-                Dim reader As OleDbDataReader = cmdstring6.ExecuteReader()
-                reader.Read()
-                Dim TagId = reader.GetValue(0)
-                Dim cmdstring4 As OleDbCommand = New OleDbCommand(cmdstring, dbconn)
-                cmdstring4.CommandType = Data.CommandType.Text
-                cmdstring4.Parameters.AddWithValue("@f1", Request.Params("ID"))
-                cmdstring4.Parameters.AddWithValue("@f2", TagId)
-                cmdstring4.ExecuteNonQuery()
             Next
-        End If
+            Dim tagA As String()
+            If TextBox1.Text = "" Then
+                'do nothing
+            Else
+                tagA = TextBox1.Text.Split(",")
+                For Each tags As String In tagA
+                    Dim cmdstring2 As String = "INSERT INTO BookTag(Tag) Values (@f1)"
+                    Dim cmdstring3 As OleDbCommand = New OleDbCommand(cmdstring2, dbconn)
+                    cmdstring3.CommandType = Data.CommandType.Text
+                    cmdstring3.Parameters.AddWithValue("@f1", tags)
+                    cmdstring3.ExecuteNonQuery()
 
-        dbconn.Close()
+                    Dim cmdstring6 As OleDbCommand = New OleDbCommand("Select Top 1 ID from bookTag ORDER BY ID Desc", dbconn)
+                    Dim reader As OleDbDataReader = cmdstring6.ExecuteReader()
+                    reader.Read()
+                    Dim TagId = reader.GetValue(0)
+                    reader.Close()
+                    Dim cmdstring4 As OleDbCommand = New OleDbCommand(cmdstring, dbconn)
+                    cmdstring4.CommandType = Data.CommandType.Text
+                    cmdstring4.Parameters.AddWithValue("@f1", Request.Params("ID"))
+                    cmdstring4.Parameters.AddWithValue("@f2", TagId)
+                    cmdstring4.ExecuteNonQuery()
+                Next
+            End If
+        Finally
+            dbconn.Close()
+        End Try
         Response.Redirect("details.aspx?ID=" + Request.Params("ID"))
     End Sub
 End Class

@@ -82,6 +82,10 @@ Namespace System.Data.OleDb
         Public Function GetValue(ordinal As Integer) As Object
             Return Reader.GetValue(ordinal)
         End Function
+
+        Public Sub Close()
+            Reader.Close()
+        End Sub
     End Class
 
 End Namespace

@@ -25,12 +25,12 @@ Public Class SiteTests
     End Function
 
     ' Adds a book named after a new Guid and returns its details.aspx?ID= path.
-    Private Shared Function AddBook(Optional picture As Byte() = Nothing) As String
+    Private Shared Function AddBook(Optional picture As Byte() = Nothing, Optional pages As String = "321") As String
         Dim name = "Book " & Guid.NewGuid().ToString()
         Dim response = PostBack("AddBook.aspx", New Dictionary(Of String, String) From {
             {"TB_BookName", name}, {"TB_Author", "An Author"}, {"TB_Year", "1999"}, {"rbl_stars", "4"},
             {"TB_Series", "A Series"}, {"TB_Desc", "About it"}, {"TB_MainCh", "Someone"},
-            {"TB_Pages", "321"}, {"TB_WikiLink", "https://wiki.invalid/x"}, {"Btn_add", "Add book"}}, picture)
+            {"TB_Pages", pages}, {"TB_WikiLink", "https://wiki.invalid/x"}, {"Btn_add", "Add book"}}, picture)
         Assert.Equal("/confirmation.aspx", response.RequestMessage.RequestUri.AbsolutePath)
         Assert.Contains("HyperLink1", response.Content.ReadAsStringAsync().Result)
         ' The site does not say the new ID: the newest book with that name is found from the top.
@@ -55,12 +55,13 @@ Public Class SiteTests
         Assert.Equal(picture, Client.GetByteArrayAsync(src).Result)
     End Sub
 
+    ' A book needs neither a picture nor a number of pages: it names no picture file, and no pages.
     <Fact>
-    Public Sub AddedBookWithoutPictureShows()
-        Dim details = Client.GetStringAsync(AddBook()).Result
+    Public Sub AddedBookWithoutPictureOrPagesShows()
+        Dim details = Client.GetStringAsync(AddBook(pages:="")).Result
         Assert.Contains("Stars: 4", details)
-        Dim src = Regex.Match(details, "<img src='(pictures/[0-9a-f-]+\.jpg)'").Groups(1).Value
-        Assert.Equal(Net.HttpStatusCode.NotFound, Client.GetAsync(src).Result.StatusCode)
+        Assert.Contains("<img src=''", details)
+        Assert.Contains("<p>Pages: </p>", details)
     End Sub
 
     <Fact>
