@@ -137,15 +137,16 @@ namespace Prototype.Components.Animator
                     // The 540-wide bar is split in thirds at 180 and 360. In the left third only
                     // Maximum moves, so the left edge stays put. In the right third only Minimum
                     // moves, and in the middle both move. Delta is an int, so one 120 notch moves
-                    // an edge by 1: wheel up over the left third turns 0–20 into 0–19.
+                    // an edge by 1: wheel up over the left third turns 0–20 into 0–19, over the
+                    // middle into 1–19.
                     if (pos.X < 180)
                         animatorBarTopTickBar.Maximum = animatorBarTopTickBar.Maximum - (e.Delta / 120);
                     else if (pos.X > 360)
                         animatorBarTopTickBar.Minimum = animatorBarTopTickBar.Minimum + (e.Delta / 120);
                     else
                     {
-                        animatorBarTopTickBar.Maximum = animatorBarTopTickBar.Maximum - (e.Delta / 240);
-                        animatorBarTopTickBar.Minimum = animatorBarTopTickBar.Minimum + (e.Delta / 240);
+                        animatorBarTopTickBar.Maximum = animatorBarTopTickBar.Maximum - (e.Delta / 120);
+                        animatorBarTopTickBar.Minimum = animatorBarTopTickBar.Minimum + (e.Delta / 120);
                     }
                 }
                 // Clamp to end, except that a negative TrimmEnd lets the range reach past it by
@@ -303,7 +304,7 @@ namespace Prototype.Components.Animator
         {
             if (currentfield != null)
             {
-                if (currentfield.Text != string.Empty)
+                if (IsNumber(currentfield))
                 {
                     TimeCursor.Ticks.Add(Double.Parse(currentfield.Text, CultureInfo.InvariantCulture));
                     // SetTimelineCursor rewrites currentfield.Text, which raises this handler
@@ -406,11 +407,20 @@ namespace Prototype.Components.Animator
         #endregion
 
         #region eventhandler
+        /// <summary>
+        /// Whether the field holds what Double.Parse reads; a field being typed may hold "" or "-".
+        /// </summary>
+        private static bool IsNumber(TextBox field)
+        {
+            return Double.TryParse(field.Text, NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out _);
+        }
+
         private void textChanged_duration(object sender, RoutedEventArgs e)
         {
             if (durationfield != null && endfield != null)
             {
-                if (durationfield.Text != string.Empty && startfield.Text != string.Empty && endfield.Text != string.Empty)
+                // The sender's text is the duration that both fields take.
+                if (IsNumber(sender as TextBox) && IsNumber(startfield) && IsNumber(endfield))
                 {
                     // Shared by durationpreset and durationfield. Each writes the other's Text,
                     // and those writes raise this handler again, as does the endfield write
@@ -451,9 +461,8 @@ namespace Prototype.Components.Animator
                     {
                         if (timeline.selectedTracks.Count > 0)
                         {
-                            // Int32.Parse needs a whole number here; "12.5" throws
-                            // FormatException.
-                            timeline.selectedTracks.First().Duration = Int32.Parse(durationfield.Text, CultureInfo.InvariantCulture);
+                            // Truncated like the editor's Duration above.
+                            timeline.selectedTracks.First().Duration = (int)Double.Parse(durationfield.Text, CultureInfo.InvariantCulture);
                             timeline.selectedTracks.First().Ticks.Add(Double.Parse(startfield.Text, CultureInfo.InvariantCulture));
                         }
                     }
@@ -465,7 +474,7 @@ namespace Prototype.Components.Animator
         {
             if (durationfield != null)
             {
-                if (durationfield.Text != string.Empty && startfield.Text != string.Empty && endfield.Text != string.Empty)
+                if (IsNumber(durationfield) && IsNumber(startfield) && IsNumber(endfield))
                 {
                     // Duration is derived: end 25 with start 5 gives 20. Writing durationfield
                     // then runs textChanged_duration, which writes end = start + duration back.
@@ -497,7 +506,7 @@ namespace Prototype.Components.Animator
             // durationfield, declared later, is assigned. The null check skips that pass.
             if (durationfield != null)
             {
-                if (durationfield.Text != string.Empty && startfield.Text != string.Empty && endfield.Text != string.Empty)
+                if (IsNumber(durationfield) && IsNumber(startfield) && IsNumber(endfield))
                 {
                     // Changing start moves the whole range and keeps the duration: start 5 with
                     // duration 20 gives end 25.
@@ -685,16 +694,16 @@ namespace Prototype.Components.Animator
         {
             if (timeline != null)
             {
-                // Maps local time onto the main timeline, counted from its Minimum: local 12 with
-                // a main Minimum of 5 gives 7. Times outside the main range get -1 or Maximum + 1.
+                // Both cursors count the same time, so the main one takes the local tick. Times
+                // outside the main range get -1 or Maximum + 1.
                 if (TimeCursor.Ticks.Last() < timeline.TimelineBarTickBar.Minimum)
                     timeline.TimeCursor.Ticks.Add(-1);
                 else if (TimeCursor.Ticks.Last() > timeline.TimelineBarTickBar.Maximum)
                     timeline.TimeCursor.Ticks.Add(timeline.TimelineBarTickBar.Maximum + 1);
                 else
-                    timeline.TimeCursor.Ticks.Add(TimeCursor.Ticks.Last() - timeline.TimelineBarTickBar.Minimum);
-                // currentfield shows the mapped value, not the local tick.
-                currentfield.Text = (TimeCursor.Ticks.Last() - timeline.TimelineBarTickBar.Minimum).ToString();
+                    timeline.TimeCursor.Ticks.Add(TimeCursor.Ticks.Last());
+                // currentfield shows the local tick, which its handler reads back unchanged.
+                currentfield.Text = TimeCursor.Ticks.Last().ToString();
             }
         }
 
@@ -769,6 +778,7 @@ namespace Prototype.Components.Animator
                     drag.Maximum = drag.Maximum - value;
                     if (drag.Minimum < Double.Parse(startfield.Text))
                     {
+                        drag.Maximum = drag.Maximum + Double.Parse(startfield.Text) - drag.Minimum;
                         drag.Minimum = Double.Parse(startfield.Text);
                     }
                     changed = true;
@@ -781,6 +791,7 @@ namespace Prototype.Components.Animator
                     drag.Maximum = drag.Maximum + value;
                     if (drag.Maximum > Double.Parse(endfield.Text))
                     {
+                        drag.Minimum = drag.Minimum - (drag.Maximum - Double.Parse(endfield.Text));
                         drag.Maximum = Double.Parse(endfield.Text);
                     }
                     changed = true;
@@ -818,14 +829,14 @@ namespace Prototype.Components.Animator
                     ticks--;
                 Point pos = e.GetPosition(sender as IInputElement);
                 var distance = pos.X - offset.X;
-                if (distance > animatorBar.ActualWidth / ticks)
+                if (distance > animatorBar.ActualWidth / ticks && cursor.Ticks.Last() < cursor.Maximum)
                 {
                     cursor.Ticks.Add(cursor.Ticks.Last() + 1);
                     // offset moves only when a step is taken, so sub-tick movement builds up until
                     // it passes one tick width.
                     offset = pos;
                 }
-                else if (distance < -animatorBar.ActualWidth / ticks)
+                else if (distance < -animatorBar.ActualWidth / ticks && cursor.Ticks.Last() > cursor.Minimum)
                 {
                     cursor.Ticks.Add(cursor.Ticks.Last() - 1);
                     offset = pos;

@@ -17,7 +17,8 @@ namespace Prototype.Components.Animator
             Pen drawingPen = new Pen(fillBrush, 6);
             Size actualSize = new Size(ActualWidth, ActualHeight);
 
-            double offset = actualSize.Width * TickFrequency / (Maximum - Minimum);
+            // Pixels per frame, as tickIndex below counts frames.
+            double offset = actualSize.Width / (Maximum - Minimum);
 
             // determine the position and draw point
             double currentTickValue = Ticks[Ticks.Count - 1]; // end역할

@@ -29,8 +29,8 @@ namespace Prototype.Components.Animator
             for (int i = 0; i <= tickCount; i++)
             {
 
-                // The cursor is drawn only when that frame offset equals a whole loop index.
-                if (i == currentTickValue)
+                // The cursor is drawn on the step whose frame offset equals that of the current frame.
+                if (i * TickFrequency == currentTickValue)
                 {
                     dc.DrawLine(redPen, new Point(offset * i, -40), new Point(offset * i, -30));
                     dc.DrawLine(focusPen, new Point(offset * i, 5), new Point(offset * i, 200));

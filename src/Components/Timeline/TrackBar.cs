@@ -48,12 +48,11 @@ namespace Prototype.Components.Timeline
             {
                 _maxiTicksNumber--;
             }
-            //区间数等份平分整个控件区域，平均值量纲为1
-            double _offset = _actualSize.Width * TickFrequency / ((Maximum - Minimum));
+            // Pixels per unit, the units of the start and Duration.
+            double _offset = _actualSize.Width / ((Maximum - Minimum));
             double _locate = (double)(Ticks[Ticks.Count - 1]);
             // The cast truncates a fractional start, so 5.7 becomes 5. Then x is _offset times
-            // this: width 600, range 0..60 and TickFrequency 1 give _offset 10, so a start of 5
-            // lands at x 50.
+            // this: width 600 and range 0..60 give _offset 10, so a start of 5 lands at x 50.
             int _realEndLocate = (int)(_locate - Minimum);
             if(_locate >= Minimum)
             {

@@ -190,14 +190,14 @@ namespace Prototype.Components.Timeline {
         }
         private void click_TrackBeginning(object sender, RoutedEventArgs e) {
             var track = getContextParent(sender) as TrackBar;
-            TimeCursor.Ticks.Add(track.Ticks.Last() - track.Minimum);
+            TimeCursor.Ticks.Add(track.Ticks.Last());
             if(animator != null) {//if there is an animator
                 SetAnimatorCursor();
             }
         }
         private void click_TrackEnd(object sender, RoutedEventArgs e) {
             TrackBar track = getContextParent(sender) as TrackBar;
-            TimeCursor.Ticks.Add(track.Ticks.Last() - track.Minimum + track.Duration);
+            TimeCursor.Ticks.Add(track.Ticks.Last() + track.Duration);
             if(animator != null) {//if there is an animator
                 SetAnimatorCursor();
             }
@@ -315,6 +315,10 @@ namespace Prototype.Components.Timeline {
                         currentTrack.Overlaping = false;
                     }
                     click_TrackBar(currentTrackGrid, new MouseEventArgs(Mouse.PrimaryDevice, DateTime.Now.Year));
+                    // One overlap is enough: a track further up must not clear it again.
+                    if(currentTrack.Overlaping) {
+                        break;
+                    }
                 }
             }
         }
@@ -667,9 +671,8 @@ namespace Prototype.Components.Timeline {
             }
         }
         /// <summary>
-        /// The animator cursor is the timeline tick minus the visible start: with Minimum 20 and
-        /// the cursor at 35 it gets 15. Outside the animator's range it is parked one step past the
-        /// nearer end and keying is disabled.
+        /// The animator cursor takes the timeline tick, as both count the same time. Outside the
+        /// animator's range it is parked one step past the nearer end and keying is disabled.
         /// </summary>
         private void SetAnimatorCursor() {
             //set animators cursor position and clamp it
@@ -684,14 +687,14 @@ namespace Prototype.Components.Timeline {
                 animator.autokeying.IsEnabled = false;
                 animator.autokeying.IsChecked = false;
             } else {
-                animator.TimeCursor.Ticks.Add(TimeCursor.Ticks.Last() - TimelineBarTickBar.Minimum);
+                animator.TimeCursor.Ticks.Add(TimeCursor.Ticks.Last());
                 // Auto-keying is re-checked only when setkey is disabled.
                 if(animator.setkey.IsEnabled == false) {
                     animator.autokeying.IsChecked = true;
                 }
                 animator.autokeying.IsEnabled = true;
             }
-            animator.currentfield.Text = ((TimeCursor.Ticks.Last() - TimelineBarTickBar.Minimum).ToString());
+            animator.currentfield.Text = TimeCursor.Ticks.Last().ToString();
         }
 
         private void up_TimelineOrTimecursor(object sender, MouseEventArgs e) {
@@ -737,6 +740,7 @@ namespace Prototype.Components.Timeline {
                     drag.Minimum -= deltaTick;
                     drag.Maximum -= deltaTick;
                     if(drag.Minimum < 0) {
+                        drag.Maximum -= drag.Minimum;
                         drag.Minimum = 0;
                     }
                 } else if(now.X < offset.X && drag.Maximum < 100) {
@@ -745,6 +749,7 @@ namespace Prototype.Components.Timeline {
                     drag.Minimum += deltaTick;
                     drag.Maximum += deltaTick;
                     if(drag.Maximum > 100) {
+                        drag.Minimum -= drag.Maximum - 100;
                         drag.Maximum = 100;
                     }
                 }
@@ -773,10 +778,10 @@ namespace Prototype.Components.Timeline {
                 }
                 Point now = e.GetPosition(sender as IInputElement);
                 double delta = now.X - offset.X;
-                if(delta > (grid.ActualWidth / count)) {
+                if(delta > (grid.ActualWidth / count) && cursor.Ticks.Last() < cursor.Maximum) {
                     cursor.Ticks.Add(cursor.Ticks.Last() + 1);
                     offset = now;
-                } else if(delta < -(grid.ActualWidth / count)) {
+                } else if(delta < -(grid.ActualWidth / count) && cursor.Ticks.Last() > cursor.Minimum) {
                     cursor.Ticks.Add(cursor.Ticks.Last() - 1);
                     offset = now;
                 }
