@@ -52,9 +52,9 @@ namespace Prototype.Components.Timeline {
                 // These controls are found by walking five parents up to MainWindow, so this only
                 // works while the Timeline sits four Grids deep in it. They are resolved again
                 // whenever the last track has been deleted.
-                animator = ((((((this.Parent as Grid).Parent as Grid).Parent as Grid).Parent as Grid).Parent as MainWindow).animatorXaml as Animator.Animator);
-                sceneExplorer = ((((((this.Parent as Grid).Parent as Grid).Parent as Grid).Parent as Grid).Parent as MainWindow).sceneexplorer as SceneExplorer.SceneExplorer);
-                tipWindow = ((((((this.Parent as Grid).Parent as Grid).Parent as Grid).Parent as Grid).Parent as MainWindow).tipwindow as TipWindow.TipWindow);
+                animator = (((((this.Parent as Grid).Parent as Grid).Parent as Grid).Parent as Grid).Parent as MainWindow).animatorXaml;
+                sceneExplorer = (((((this.Parent as Grid).Parent as Grid).Parent as Grid).Parent as Grid).Parent as MainWindow).sceneexplorer;
+                tipWindow = (((((this.Parent as Grid).Parent as Grid).Parent as Grid).Parent as Grid).Parent as MainWindow).tipwindow;
             }
 
             animator.IsEnabled = true;
@@ -211,11 +211,11 @@ namespace Prototype.Components.Timeline {
             TrackBar track = getContextParent(sender) as TrackBar;
             Grid grid = track.Parent as Grid;
             Grid parentGrid = grid.Parent as Grid;
-            int indx = parentGrid.Children.IndexOf(grid);
-            parentGrid.Children.RemoveAt(indx); //remove track
-            (((TrackPanel.Children.Cast<UIElement>().ToList()).First() as Expander).Content as StackPanel).Children.RemoveAt(indx - 1); //remove Label
+            int index = parentGrid.Children.IndexOf(grid);
+            parentGrid.Children.RemoveAt(index); //remove track
+            ((TrackPanel.Children[0] as Expander).Content as StackPanel).Children.RemoveAt(index - 1); //remove Label
             //if last track
-            if(((((TrackPanel.Children.Cast<UIElement>().ToList()).First() as Expander).Content as StackPanel).Children.Count) < 1) {
+            if((((TrackPanel.Children[0] as Expander).Content as StackPanel).Children.Count) < 1) {
                 TrackPanel.Children.RemoveAt(0); //remove expander
                 objectExpander = null;
                 trackStack = null;
@@ -229,14 +229,13 @@ namespace Prototype.Components.Timeline {
             animator.presetview.Visibility = Visibility.Hidden;
             animator.keyframeview.Visibility = Visibility.Hidden;
             animator.fcurveview.Visibility = Visibility.Hidden;
-            TrackBar trackTemp = (grid.Children.Cast<TrackBar>().ToList()).First() as TrackBar;
-            // After the removal, the following grids have shifted down into indx. Each one moves
+            // After the removal, the following grids have shifted down into index. Each one moves
             // up one 30 px row and is re-selected so its colour matches its new overlap state.
-            for(int i = indx; i < parentGrid.Children.Count; i++) {//refresh positions of the following tracks
-                Grid trackGrid = parentGrid.Children.Cast<UIElement>().ToList()[i] as Grid;
-                TrackBar editBarTrack = (trackGrid.Children.Cast<TrackBar>().ToList()).First() as TrackBar;
+            for(int i = index; i < parentGrid.Children.Count; i++) {//refresh positions of the following tracks
+                Grid trackGrid = parentGrid.Children[i] as Grid;
+                TrackBar editBarTrack = trackGrid.Children[0] as TrackBar;
                 editBarTrack.Offset -= 30;
-                if(editBarTrack.TrackType == trackTemp.TrackType) {
+                if(editBarTrack.TrackType == track.TrackType) {
                     editBarTrack.Overlaping = false;
                 }
                 click_TrackBar(trackGrid, new MouseEventArgs(Mouse.PrimaryDevice, DateTime.Now.Year));
@@ -260,34 +259,34 @@ namespace Prototype.Components.Timeline {
                 Width = 18,
                 Height = 18
             };
-            Label type_counter = new Label() {
+            Label trackName = new Label() {
                 Content = (type + "-track" + trackCounter.ToString()),
             };
             show.Checked += click_showTrack;
             show.Unchecked += click_hideTrack;
             label.Children.Add(show);
-            label.Children.Add(type_counter);
+            label.Children.Add(trackName);
             trackStack.Children.Add(label);
         }
         private void click_showTrack(object sender, RoutedEventArgs e) {
             var toggle = sender as ToggleButton;
-            var temp = (toggle.Parent as StackPanel).Children.Cast<UIElement>().ToList()[1] as Label;
-            temp.Foreground = new SolidColorBrush(Colors.Black);
-            var stackPanel = temp.Parent as StackPanel;
+            var label = (toggle.Parent as StackPanel).Children[1] as Label;
+            label.Foreground = new SolidColorBrush(Colors.Black);
+            var stackPanel = label.Parent as StackPanel;
             var parent = stackPanel.Parent as StackPanel;
-            int index = parent.Children.IndexOf(temp.Parent as StackPanel);
+            int index = parent.Children.IndexOf(label.Parent as StackPanel);
             // Label index + 1 gives the track grid, because TrackEditor's child 0 is the tick bar.
-            Grid trackGrid = TrackEditor.Children.Cast<UIElement>().ToList()[index + 1] as Grid;
+            Grid trackGrid = TrackEditor.Children[index + 1] as Grid;
             trackGrid.Visibility = Visibility.Visible;
         }
         private void click_hideTrack(object sender, RoutedEventArgs e) {
             var toggle = sender as ToggleButton;
-            var temp = (toggle.Parent as StackPanel).Children.Cast<UIElement>().ToList()[1] as Label;
-            temp.Foreground = new SolidColorBrush(Colors.Gray);
-            var stackPanel = temp.Parent as StackPanel;
+            var label = (toggle.Parent as StackPanel).Children[1] as Label;
+            label.Foreground = new SolidColorBrush(Colors.Gray);
+            var stackPanel = label.Parent as StackPanel;
             var parent = stackPanel.Parent as StackPanel;
-            int index = parent.Children.IndexOf(temp.Parent as StackPanel);
-            Grid trackGrid = TrackEditor.Children.Cast<UIElement>().ToList()[index + 1] as Grid;
+            int index = parent.Children.IndexOf(label.Parent as StackPanel);
+            Grid trackGrid = TrackEditor.Children[index + 1] as Grid;
             trackGrid.Visibility = Visibility.Collapsed;
         }
 
@@ -296,12 +295,12 @@ namespace Prototype.Components.Timeline {
         /// performed.
         /// </summary>
         private void HighlightAnimationOverlap(Grid currentTrackGrid) {
-            List<UIElement> grids = TrackEditor.Children.Cast<UIElement>().ToList().Skip(1).ToList(); // 1. grid ist die timeline bar
-            TrackBar currentTrack = currentTrackGrid.Children.Cast<UIElement>().ToList().First() as TrackBar;
+            List<UIElement> grids = TrackEditor.Children.Cast<UIElement>().Skip(1).ToList(); // 1. grid ist die timeline bar
+            TrackBar currentTrack = currentTrackGrid.Children[0] as TrackBar;
             string trackType = currentTrack.TrackType;
 
             for(int i = grids.IndexOf(currentTrackGrid) - 1; i >= 0; i--) {
-                TrackBar trackBar = (grids[i] as Grid).Children.Cast<UIElement>().ToList().First() as TrackBar;
+                TrackBar trackBar = (grids[i] as Grid).Children[0] as TrackBar;
                 if(trackType == trackBar.TrackType) {
                     // Overlap means this start lies inside the other's [start, start + duration),
                     // or this track starts earlier and ends after the other begins. With the other
@@ -395,20 +394,20 @@ namespace Prototype.Components.Timeline {
         }
 
         private void click_Save(object sender, RoutedEventArgs e) {
-            Window window_save = new Window() {
+            Window saveWindow = new Window() {
                 Title = "Save as Asset",
                 Width = 350,
                 Height = 250
             };
-            StackPanel p = new StackPanel() {
+            StackPanel panel = new StackPanel() {
                 Orientation = Orientation.Vertical,
                 VerticalAlignment = VerticalAlignment.Center
             };
-            p.Children.Add(new Label() { Content = "Asset title:" });
-            p.Children.Add(new TextBox() { Text = "Track.animation" });
-            p.Children.Add(new Button() { Content = "Save", IsCancel = true });
-            window_save.Content = p;
-            window_save.ShowDialog();
+            panel.Children.Add(new Label() { Content = "Asset title:" });
+            panel.Children.Add(new TextBox() { Text = "Track.animation" });
+            panel.Children.Add(new Button() { Content = "Save", IsCancel = true });
+            saveWindow.Content = panel;
+            saveWindow.ShowDialog();
         }
 
         /// <summary>
@@ -418,11 +417,11 @@ namespace Prototype.Components.Timeline {
         private void click_TrackBar(object sender, MouseEventArgs e) {
             //reset all to default color if key not pressed
             if(!Keyboard.IsKeyDown(Key.LeftCtrl) && selectedTracks.Count != 0) {
-                foreach(TrackBar temp in selectedTracks) {
-                    if(temp.Overlaping == false) {
-                        temp.Fill = new SolidColorBrush(Colors.LightBlue);
+                foreach(TrackBar track in selectedTracks) {
+                    if(track.Overlaping == false) {
+                        track.Fill = new SolidColorBrush(Colors.LightBlue);
                     } else {
-                        temp.Fill = new SolidColorBrush(Colors.LightCoral);
+                        track.Fill = new SolidColorBrush(Colors.LightCoral);
                     }
                 }
                 selectedTracks.Clear();
@@ -431,7 +430,7 @@ namespace Prototype.Components.Timeline {
             };
 
             var trackGrid = sender as Grid;
-            TrackBar currentTrack = trackGrid.Children.Cast<UIElement>().ToList().First() as TrackBar;
+            TrackBar currentTrack = trackGrid.Children[0] as TrackBar;
             if(!currentTrack.Overlaping) {
                 currentTrack.Fill = new SolidColorBrush(Colors.Cyan);
                 if(tipWindow != null) {
@@ -466,7 +465,7 @@ namespace Prototype.Components.Timeline {
         private void down_TrackBar(object sender, MouseEventArgs e) {
             click_TrackBar(sender, e);
             var trackGrid = sender as Grid;
-            TrackBar track = trackGrid.Children.Cast<UIElement>().ToList().First() as TrackBar;
+            TrackBar track = trackGrid.Children[0] as TrackBar;
             offset = e.GetPosition(TrackEditor);
 
             // Number of tick intervals in the visible range. With Minimum 0, Maximum 100 and
@@ -508,7 +507,7 @@ namespace Prototype.Components.Timeline {
             TrackBar track = getContextParent(sender) as TrackBar;
             track.TrimmEnd = 0;
             track.TrimmStart = 0;
-            KeyframeEditor editor = animator.KeyframeEditor.Children.Cast<UIElement>().First() as KeyframeEditor;
+            KeyframeEditor editor = animator.KeyframeEditor.Children[0] as KeyframeEditor;
             editor.TrimmEnd = 0;
             editor.TrimmStart = 0;
             RefreshKeyframeEditor(); 
@@ -525,12 +524,12 @@ namespace Prototype.Components.Timeline {
             if(track.TrimmStart == 0) {
                 track.Duration = track.Duration - track.TrimmEnd;
                 track.TrimmEnd = 0;
-                (animator.KeyframeEditor.Children.Cast<UIElement>().First() as KeyframeEditor).TrimmEnd = 0;
+                (animator.KeyframeEditor.Children[0] as KeyframeEditor).TrimmEnd = 0;
             } else if(track.TrimmEnd == 0) {
                 track.Duration = track.Duration - track.TrimmStart;
                 track.Ticks.Add(track.Ticks.Last() + track.TrimmStart);
                 track.TrimmStart = 0;
-                (animator.KeyframeEditor.Children.Cast<UIElement>().First() as KeyframeEditor).TrimmStart = 0;
+                (animator.KeyframeEditor.Children[0] as KeyframeEditor).TrimmStart = 0;
             }
             RefreshKeyframeEditor();
             click_TrackBar(track.Parent as Grid, new MouseEventArgs(Mouse.PrimaryDevice, DateTime.Now.Year));
@@ -538,8 +537,8 @@ namespace Prototype.Components.Timeline {
 
         private void RefreshKeyframeEditor() {
             //reset keyframe editor, otherwise it will update the keyframes by lookin at the timebar not the trackbar
-            animator.zoom_Timeline(animator.AnimatorBar, new MouseWheelEventArgs(Mouse.PrimaryDevice, DateTime.Now.Year, 120));
-            animator.zoom_Timeline(animator.AnimatorBar, new MouseWheelEventArgs(Mouse.PrimaryDevice, DateTime.Now.Year, -120));
+            animator.zoom_Timeline(animator.AnimatorBar, new MouseWheelEventArgs(Mouse.PrimaryDevice, DateTime.Now.Year, Mouse.MouseWheelDeltaForOneLine));
+            animator.zoom_Timeline(animator.AnimatorBar, new MouseWheelEventArgs(Mouse.PrimaryDevice, DateTime.Now.Year, -Mouse.MouseWheelDeltaForOneLine));
         }
         private void move_extend_TrackBar(object sender, MouseEventArgs e) {
             var trackGrid = sender as Grid;
@@ -575,7 +574,7 @@ namespace Prototype.Components.Timeline {
                                 offset = now;
                                 if(Keyboard.IsKeyDown(Key.LeftShift) || Keyboard.IsKeyDown(Key.RightShift)) {
                                     trackExtend.TrimmEnd++;
-                                    (animator.KeyframeEditor.Children.Cast<UIElement>().First() as KeyframeEditor).TrimmEnd++;
+                                    (animator.KeyframeEditor.Children[0] as KeyframeEditor).TrimmEnd++;
                                 }
                             }
                         } else if(delta < -(trackGrid.ActualWidth / count)) {
@@ -586,7 +585,7 @@ namespace Prototype.Components.Timeline {
                                 offset = now;
                                 if(Keyboard.IsKeyDown(Key.LeftShift) || Keyboard.IsKeyDown(Key.RightShift)) {
                                     trackExtend.TrimmEnd--;
-                                    (animator.KeyframeEditor.Children.Cast<UIElement>().First() as KeyframeEditor).TrimmEnd--;
+                                    (animator.KeyframeEditor.Children[0] as KeyframeEditor).TrimmEnd--;
                                 }
                             }
                         }
@@ -600,7 +599,7 @@ namespace Prototype.Components.Timeline {
                                 offset = now;
                                 if(Keyboard.IsKeyDown(Key.LeftShift) || Keyboard.IsKeyDown(Key.RightShift)) {
                                     trackExtend.TrimmStart--;
-                                    (animator.KeyframeEditor.Children.Cast<UIElement>().First() as KeyframeEditor).TrimmStart--;
+                                    (animator.KeyframeEditor.Children[0] as KeyframeEditor).TrimmStart--;
                                 }
                             }
                         } else if(delta < -(trackGrid.ActualWidth / count)) {
@@ -612,7 +611,7 @@ namespace Prototype.Components.Timeline {
                                 offset = now;
                                 if(Keyboard.IsKeyDown(Key.LeftShift) || Keyboard.IsKeyDown(Key.RightShift)) {
                                     trackExtend.TrimmStart++;
-                                    (animator.KeyframeEditor.Children.Cast<UIElement>().First() as KeyframeEditor).TrimmStart++;
+                                    (animator.KeyframeEditor.Children[0] as KeyframeEditor).TrimmStart++;
                                 }
                             }
                         }
@@ -657,7 +656,7 @@ namespace Prototype.Components.Timeline {
             if(Keyboard.IsKeyDown(Key.LeftAlt) || Keyboard.IsKeyDown(Key.RightAlt)) {
                 // Integer division gives one tick per 120-unit wheel notch; smaller deltas move
                 // nothing. The result is clamped to the visible range.
-                double value = TimeCursor.Ticks.Last() + e.Delta / 120;
+                double value = TimeCursor.Ticks.Last() + e.Delta / Mouse.MouseWheelDeltaForOneLine;
                 if(value < TimeCursor.Minimum) {
                     TimeCursor.Ticks.Add(TimeCursor.Minimum);
                 } else if(value > TimeCursor.Maximum) {
@@ -710,15 +709,15 @@ namespace Prototype.Components.Timeline {
         /// </summary>
         private void down_TimelineOrTimecursor(object sender, MouseEventArgs e) {
             var grid = sender as Grid;
-            TimelineBar bar = grid.Children.Cast<UIElement>().ToList()[0] as TimelineBar;
-            TimeCursor timeCursor = grid.Children.Cast<UIElement>().ToList()[1] as TimeCursor;
+            TimelineBar bar = grid.Children[0] as TimelineBar;
+            TimeCursor timeCursor = grid.Children[1] as TimeCursor;
             offset = e.GetPosition(TimeLineBar);
             int count = (int)((timeCursor.Maximum - timeCursor.Minimum) / timeCursor.TickFrequency) + 1;
             if((timeCursor.Maximum - timeCursor.Minimum) % timeCursor.TickFrequency == 0) {
                 count -= 1;
             }
-            double ff = ((grid.ActualWidth / count) * (timeCursor.Ticks.Last() - timeCursor.Minimum)) - offset.X;
-            if(ff < 3 && ff > -3) {
+            double cursorDistance = ((grid.ActualWidth / count) * (timeCursor.Ticks.Last() - timeCursor.Minimum)) - offset.X;
+            if(cursorDistance < 3 && cursorDistance > -3) {
                 cursor = timeCursor;
             } else {
                 drag = bar;
@@ -755,17 +754,17 @@ namespace Prototype.Components.Timeline {
                 }
                 // The new range is copied to the track editor tick bar, the cursor and every track
                 // (child 0 is the tick bar), so all of them share one scale.
-                TrackEditor tickbar = TrackEditor.Children.Cast<UIElement>().ToList()[0] as TrackEditor;
+                TrackEditor tickbar = TrackEditor.Children[0] as TrackEditor;
                 tickbar.Minimum = drag.Minimum;
                 tickbar.Maximum = drag.Maximum;
 
-                TimeCursor cursor = TimeLineBar.Children.Cast<UIElement>().ToList()[1] as TimeCursor;
+                TimeCursor cursor = TimeLineBar.Children[1] as TimeCursor;
                 cursor.Minimum = drag.Minimum;
                 cursor.Maximum = drag.Maximum;
 
                 for(int i = 1; i < TrackEditor.Children.Count; i++) {
-                    Grid editPanel = TrackEditor.Children.Cast<UIElement>().ToList()[i] as Grid;
-                    TrackBar editBarTrack = (editPanel.Children.Cast<TrackBar>().ToList()).First() as TrackBar;
+                    Grid editPanel = TrackEditor.Children[i] as Grid;
+                    TrackBar editBarTrack = editPanel.Children[0] as TrackBar;
                     editBarTrack.Minimum = drag.Minimum;
                     editBarTrack.Maximum = drag.Maximum;
                 }
@@ -796,7 +795,7 @@ namespace Prototype.Components.Timeline {
             if(!Keyboard.IsKeyDown(Key.LeftAlt) && !Keyboard.IsKeyDown(Key.RightAlt)) {
                 Point now = e.GetPosition(TimeLineBar);
                 var grid = sender as Grid;
-                TimelineBar bar = grid.Children.Cast<UIElement>().ToList()[0] as TimelineBar;
+                TimelineBar bar = grid.Children[0] as TimelineBar;
                 double dist = bar.Maximum - bar.Minimum;
                 // Zooming in stops at a 25-tick range and zooming out at 100. One notch of 120 is
                 // 10 ticks.
@@ -818,17 +817,17 @@ namespace Prototype.Components.Timeline {
                 if(bar.Minimum < 0) {
                     bar.Minimum = 0;
                 }
-                TrackEditor ticks = TrackEditor.Children.Cast<UIElement>().ToList()[0] as TrackEditor;
+                TrackEditor ticks = TrackEditor.Children[0] as TrackEditor;
                 ticks.Minimum = bar.Minimum;
                 ticks.Maximum = bar.Maximum;
 
-                TimeCursor cursor = TimeLineBar.Children.Cast<UIElement>().ToList()[1] as TimeCursor;
+                TimeCursor cursor = TimeLineBar.Children[1] as TimeCursor;
                 cursor.Minimum = bar.Minimum;
                 cursor.Maximum = bar.Maximum;
 
                 for(int i = 1; i < TrackEditor.Children.Count; i++) {
-                    Grid editPanel = TrackEditor.Children.Cast<UIElement>().ToList()[i] as Grid;
-                    TrackBar editBarTrack = (editPanel.Children.Cast<TrackBar>().ToList()).First() as TrackBar;
+                    Grid editPanel = TrackEditor.Children[i] as Grid;
+                    TrackBar editBarTrack = editPanel.Children[0] as TrackBar;
                     editBarTrack.Minimum = bar.Minimum;
                     editBarTrack.Maximum = bar.Maximum;
                 }
