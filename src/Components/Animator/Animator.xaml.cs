@@ -118,21 +118,21 @@ namespace Prototype.Components.Animator
                 Point pos = e.GetPosition(AnimatorBar);
 
                 var animatorBar = sender as Grid;
-                AnimatorBar animatorBarTopTickBar = animatorBar.Children.Cast<UIElement>().ToList()[0] as AnimatorBar;
+                AnimatorBar bar = animatorBar.Children[0] as AnimatorBar;
                 // Here KeyframeEditor names the Grid field, while the type of the same name is the
                 // control held at its index 0. AnimatorBar and TimeCursor resolve the same way.
-                KeyframeEditor keyframeEdit = KeyframeEditor.Children.Cast<UIElement>().ToList()[0] as KeyframeEditor;
+                KeyframeEditor keyframeEditor = KeyframeEditor.Children[0] as KeyframeEditor;
 
-                var curMin = animatorBarTopTickBar.Maximum - animatorBarTopTickBar.Minimum;
-                // This int offset shadows the Point field. When a trim is negative, its size
-                // widens the allowed zoom-out span, and TrimmEnd wins if both are negative.
-                int offset = 0;
-                if (keyframeEdit.TrimmEnd < 0) offset = -keyframeEdit.TrimmEnd;
-                else if (keyframeEdit.TrimmStart < 0) offset = -keyframeEdit.TrimmStart;
+                var span = bar.Maximum - bar.Minimum;
+                // When a trim is negative, its size widens the allowed zoom-out span, and
+                // TrimmEnd wins if both are negative.
+                int trimOffset = 0;
+                if (keyframeEditor.TrimmEnd < 0) trimOffset = -keyframeEditor.TrimmEnd;
+                else if (keyframeEditor.TrimmStart < 0) trimOffset = -keyframeEditor.TrimmStart;
                 // && binds tighter than ||, so this reads as: zoom out (Delta below 0) only while
                 // the visible span is under duration plus trim offset, or zoom in (Delta above 0)
                 // only while the span is over 10 units.
-                if ((curMin < (Double.Parse(durationfield.Text) + offset)) && e.Delta < 0 || curMin > 10 && (e.Delta > 0))
+                if ((span < (Double.Parse(durationfield.Text) + trimOffset)) && e.Delta < 0 || span > 10 && (e.Delta > 0))
                 {
                     // The 540-wide bar is split in thirds at 180 and 360. In the left third only
                     // Maximum moves, so the left edge stays put. In the right third only Minimum
@@ -140,65 +140,65 @@ namespace Prototype.Components.Animator
                     // an edge by 1: wheel up over the left third turns 0–20 into 0–19, over the
                     // middle into 1–19.
                     if (pos.X < 180)
-                        animatorBarTopTickBar.Maximum = animatorBarTopTickBar.Maximum - (e.Delta / 120);
+                        bar.Maximum = bar.Maximum - (e.Delta / Mouse.MouseWheelDeltaForOneLine);
                     else if (pos.X > 360)
-                        animatorBarTopTickBar.Minimum = animatorBarTopTickBar.Minimum + (e.Delta / 120);
+                        bar.Minimum = bar.Minimum + (e.Delta / Mouse.MouseWheelDeltaForOneLine);
                     else
                     {
-                        animatorBarTopTickBar.Maximum = animatorBarTopTickBar.Maximum - (e.Delta / 120);
-                        animatorBarTopTickBar.Minimum = animatorBarTopTickBar.Minimum + (e.Delta / 120);
+                        bar.Maximum = bar.Maximum - (e.Delta / Mouse.MouseWheelDeltaForOneLine);
+                        bar.Minimum = bar.Minimum + (e.Delta / Mouse.MouseWheelDeltaForOneLine);
                     }
                 }
                 // Clamp to end, except that a negative TrimmEnd lets the range reach past it by
                 // that amount: end 20 with TrimmEnd -3 allows Maximum up to 23.
-                if (animatorBarTopTickBar.Maximum > Double.Parse(endfield.Text))
+                if (bar.Maximum > Double.Parse(endfield.Text))
                 {
-                    if (keyframeEdit.TrimmEnd < 0)
+                    if (keyframeEditor.TrimmEnd < 0)
                     {
-                        if (animatorBarTopTickBar.Maximum > (Double.Parse(endfield.Text) - keyframeEdit.TrimmEnd))
+                        if (bar.Maximum > (Double.Parse(endfield.Text) - keyframeEditor.TrimmEnd))
                         {
-                            animatorBarTopTickBar.Maximum = Double.Parse(endfield.Text) - keyframeEdit.TrimmEnd;
+                            bar.Maximum = Double.Parse(endfield.Text) - keyframeEditor.TrimmEnd;
                         }
                     }
                     else
-                        animatorBarTopTickBar.Maximum = Double.Parse(endfield.Text);
+                        bar.Maximum = Double.Parse(endfield.Text);
                 }
                 // Same rule for start: start 0 with TrimmStart -2 allows Minimum down to -2.
-                if (animatorBarTopTickBar.Minimum < Double.Parse(startfield.Text))
+                if (bar.Minimum < Double.Parse(startfield.Text))
                 {
-                    if (keyframeEdit.TrimmStart < 0)
+                    if (keyframeEditor.TrimmStart < 0)
                     {
-                        if (animatorBarTopTickBar.Minimum < (Double.Parse(startfield.Text) + keyframeEdit.TrimmStart))
+                        if (bar.Minimum < (Double.Parse(startfield.Text) + keyframeEditor.TrimmStart))
                         {
-                            animatorBarTopTickBar.Minimum = Double.Parse(startfield.Text) + keyframeEdit.TrimmStart;
+                            bar.Minimum = Double.Parse(startfield.Text) + keyframeEditor.TrimmStart;
                         }
                     }
                     else
-                        animatorBarTopTickBar.Minimum = Double.Parse(startfield.Text);
+                        bar.Minimum = Double.Parse(startfield.Text);
                 }
-                keyframeEdit.Minimum = animatorBarTopTickBar.Minimum;
-                keyframeEdit.Maximum = animatorBarTopTickBar.Maximum;
+                keyframeEditor.Minimum = bar.Minimum;
+                keyframeEditor.Maximum = bar.Maximum;
                 // Truncated to int: Minimum 3.0 with start 0 gives StartOffset 3.
-                keyframeEdit.StartOffset = (int)(keyframeEdit.Minimum - Double.Parse(startfield.Text));
+                keyframeEditor.StartOffset = (int)(keyframeEditor.Minimum - Double.Parse(startfield.Text));
 
                 // Child order in the XAML is relied on: index 0 of the bar Grid is the AnimatorBar
                 // and index 1 the TimeCursor.
-                TimeCursor cursor = AnimatorBar.Children.Cast<UIElement>().ToList()[1] as TimeCursor;
-                cursor.Minimum = animatorBarTopTickBar.Minimum;
-                cursor.Maximum = animatorBarTopTickBar.Maximum;
+                TimeCursor cursor = AnimatorBar.Children[1] as TimeCursor;
+                cursor.Minimum = bar.Minimum;
+                cursor.Maximum = bar.Maximum;
 
                 // In the KeyframeEditor Grid, index 0 is the KeyframeEditor control and every
                 // later child is a row built by createKeyframePoint, so rows start at 1. The
                 // foreach cast needs every child of a row's StackPanel to be a KeyframePoint.
                 for (int i = 1; i < KeyframeEditor.Children.Count; i++)
                 {
-                    Grid keyframes = KeyframeEditor.Children.Cast<UIElement>().ToList()[i] as Grid;
-                    StackPanel keyframeView = keyframes.Children.Cast<UIElement>().First() as StackPanel;
+                    Grid keyframeGrid = KeyframeEditor.Children[i] as Grid;
+                    StackPanel keyframePoints = keyframeGrid.Children[0] as StackPanel;
 
-                    foreach (KeyframePoint k in keyframeView.Children)
+                    foreach (KeyframePoint k in keyframePoints.Children)
                     {
-                        k.Minimum = animatorBarTopTickBar.Minimum;
-                        k.Maximum = animatorBarTopTickBar.Maximum;
+                        k.Minimum = bar.Minimum;
+                        k.Maximum = bar.Maximum;
                     }
                 }
             }
@@ -324,17 +324,17 @@ namespace Prototype.Components.Animator
             // Index 0 is the editor control, not a row, hence index > 0. The cursor jumps to that
             // row's first point.
             int index = KeyframeEditor.Children.IndexOf(keyframeGrid) - 1;
-            KeyframePoint kidl = null;
+            KeyframePoint firstKeyframe = null;
             if (index > 0)
             {
                 var upperKeyframeGrid = KeyframeEditor.Children[index] as Grid;
                 var upperKeyframePoints = upperKeyframeGrid.Children[0] as StackPanel;
-                kidl = upperKeyframePoints.Children[0] as KeyframePoint;
+                firstKeyframe = upperKeyframePoints.Children[0] as KeyframePoint;
             }
             else return;
 
 
-            TimeCursor.Ticks.Add(kidl.Ticks.Last());
+            TimeCursor.Ticks.Add(firstKeyframe.Ticks.Last());
             SetTimelineCursor();
         }
 
@@ -344,16 +344,16 @@ namespace Prototype.Components.Animator
             var keyframePoints = keyframePoint.Parent as StackPanel;
             var keyframeGrid = keyframePoints.Parent as Grid;
             int index = KeyframeEditor.Children.IndexOf(keyframeGrid) + 1;
-            KeyframePoint kidl = null;
+            KeyframePoint firstKeyframe = null;
             if (index < KeyframeEditor.Children.Count)
             {
                 var nextKeyframeGrid = KeyframeEditor.Children[index] as Grid;
                 var nextKeyframePoints = nextKeyframeGrid.Children[0] as StackPanel;
-                kidl = nextKeyframePoints.Children[0] as KeyframePoint;
+                firstKeyframe = nextKeyframePoints.Children[0] as KeyframePoint;
             }
             else return;
 
-            TimeCursor.Ticks.Add(kidl.Ticks.Last());
+            TimeCursor.Ticks.Add(firstKeyframe.Ticks.Last());
             SetTimelineCursor();
         }
 
@@ -436,7 +436,7 @@ namespace Prototype.Components.Animator
                         durationpreset.Text = durationfield.Text;
                         endfield.Text = (Double.Parse(startfield.Text, CultureInfo.InvariantCulture) + Double.Parse(durationfield.Text, CultureInfo.InvariantCulture)).ToString();
                         AnimatorBarTickBar.Maximum = Double.Parse(endfield.Text, CultureInfo.InvariantCulture);
-                        KeyframeEditor keyframeEditor = KeyframeEditor.Children.Cast<UIElement>().First() as KeyframeEditor;
+                        KeyframeEditor keyframeEditor = KeyframeEditor.Children[0] as KeyframeEditor;
                         keyframeEditor.Maximum = Double.Parse(endfield.Text, CultureInfo.InvariantCulture);
                         // Truncated: a duration of 12.5 becomes 12.
                         keyframeEditor.Duration = (int)Double.Parse(durationfield.Text, CultureInfo.InvariantCulture);
@@ -446,9 +446,7 @@ namespace Prototype.Components.Animator
                             var keyframeGrids = KeyframeEditor.Children.Cast<UIElement>().ToList().GetRange(1, KeyframeEditor.Children.Count - 1);
                             foreach (Grid keyframeGrid in keyframeGrids)
                             {
-                                // Cast is lazy and First only casts the first child, so the
-                                // notification Label that may follow the StackPanel is never cast.
-                                var keyframePoints = keyframeGrid.Children.Cast<StackPanel>().First();
+                                var keyframePoints = keyframeGrid.Children[0] as StackPanel;
                                 foreach (KeyframePoint keyframe in keyframePoints.Children)
                                 {
                                     keyframe.Maximum = Double.Parse(endfield.Text, CultureInfo.InvariantCulture);
@@ -480,7 +478,7 @@ namespace Prototype.Components.Animator
                     // then runs textChanged_duration, which writes end = start + duration back.
                     durationfield.Text = (Double.Parse(endfield.Text, CultureInfo.InvariantCulture) - Double.Parse(startfield.Text, CultureInfo.InvariantCulture)).ToString();
                     AnimatorBarTickBar.Maximum = Double.Parse(endfield.Text, CultureInfo.InvariantCulture);
-                    KeyframeEditor keyframeEditor = KeyframeEditor.Children.Cast<UIElement>().First() as KeyframeEditor;
+                    KeyframeEditor keyframeEditor = KeyframeEditor.Children[0] as KeyframeEditor;
                     keyframeEditor.Maximum = Double.Parse(endfield.Text, CultureInfo.InvariantCulture);
                     TimeCursor.Maximum = Double.Parse(endfield.Text, CultureInfo.InvariantCulture);
                     if (KeyframeEditor.Children.Count > 1 && (keyframeEditor.TrimmEnd != 0 || keyframeEditor.TrimmStart != 0))
@@ -488,7 +486,7 @@ namespace Prototype.Components.Animator
                         var keyframeGrids = KeyframeEditor.Children.Cast<UIElement>().ToList().GetRange(1, KeyframeEditor.Children.Count - 1);
                         foreach (Grid keyframeGrid in keyframeGrids)
                         {
-                            var keyframePoints = keyframeGrid.Children.Cast<StackPanel>().First();
+                            var keyframePoints = keyframeGrid.Children[0] as StackPanel;
                             foreach (KeyframePoint keyframe in keyframePoints.Children)
                             {
                                 keyframe.Maximum = Double.Parse(endfield.Text, CultureInfo.InvariantCulture);
@@ -512,7 +510,7 @@ namespace Prototype.Components.Animator
                     // duration 20 gives end 25.
                     endfield.Text = (Double.Parse(startfield.Text, CultureInfo.InvariantCulture) + Double.Parse(durationfield.Text, CultureInfo.InvariantCulture)).ToString();
                     AnimatorBarTickBar.Minimum = Double.Parse(startfield.Text, CultureInfo.InvariantCulture);
-                    KeyframeEditor keyframeEditor = KeyframeEditor.Children.Cast<UIElement>().First() as KeyframeEditor;
+                    KeyframeEditor keyframeEditor = KeyframeEditor.Children[0] as KeyframeEditor;
                     keyframeEditor.Minimum = Double.Parse(startfield.Text, CultureInfo.InvariantCulture);
                     TimeCursor.Minimum = Double.Parse(startfield.Text, CultureInfo.InvariantCulture);
                     if (KeyframeEditor.Children.Count > 1 && (keyframeEditor.TrimmEnd != 0 || keyframeEditor.TrimmStart != 0))
@@ -520,7 +518,7 @@ namespace Prototype.Components.Animator
                         var keyframeGrids = KeyframeEditor.Children.Cast<UIElement>().ToList().GetRange(1, KeyframeEditor.Children.Count - 1);
                         foreach (Grid keyframeGrid in keyframeGrids)
                         {
-                            var keyframePoints = keyframeGrid.Children.Cast<StackPanel>().First();
+                            var keyframePoints = keyframeGrid.Children[0] as StackPanel;
                             foreach (KeyframePoint keyframe in keyframePoints.Children)
                             {
                                 keyframe.Minimum = Double.Parse(startfield.Text, CultureInfo.InvariantCulture);
@@ -635,17 +633,17 @@ namespace Prototype.Components.Animator
             presetview.Visibility = Visibility.Collapsed;
             axisselection.Visibility = Visibility.Visible;
 
-            var pOR = ((((Parent as Grid).Parent as Grid).Parent as Grid).Parent as Grid).Parent as MainWindow;
-            ToolBar.ToolBar toolbar = pOR.toolbar;
-            PropertyEditor.PropertyEditor propertyEditor = pOR.propertyeditor;
+            var mainWindow = ((((Parent as Grid).Parent as Grid).Parent as Grid).Parent as Grid).Parent as MainWindow;
+            ToolBar.ToolBar toolbar = mainWindow.toolbar;
+            PropertyEditor.PropertyEditor propertyEditor = mainWindow.propertyeditor;
             // The rest of the window stays disabled and the scene dimmed until
             // click_ConfirmSelection restores them.
-            pOR.timelineXaml.IsEnabled
-                = pOR.animationexplorer.IsEnabled
+            mainWindow.timelineXaml.IsEnabled
+                = mainWindow.animationexplorer.IsEnabled
                 = propertyEditor.IsEnabled
                 = toolbar.IsEnabled
                 = false;
-            pOR.scene.Opacity = 0.5;
+            mainWindow.scene.Opacity = 0.5;
         }
 
         private void click_ConfirmSelection(object sender, RoutedEventArgs e)
@@ -666,16 +664,16 @@ namespace Prototype.Components.Animator
                     otheraxis.Content = "Sphere body - " + t.Content?.ToString() + " axis";
             }
 
-            var pOR = ((((Parent as Grid).Parent as Grid).Parent as Grid).Parent as Grid).Parent as MainWindow;
-            ToolBar.ToolBar toolbar = pOR.toolbar;
-            PropertyEditor.PropertyEditor propertyEditor = pOR.propertyeditor;
-            pOR.timelineXaml.IsEnabled
-                = pOR.animationexplorer.IsEnabled
+            var mainWindow = ((((Parent as Grid).Parent as Grid).Parent as Grid).Parent as Grid).Parent as MainWindow;
+            ToolBar.ToolBar toolbar = mainWindow.toolbar;
+            PropertyEditor.PropertyEditor propertyEditor = mainWindow.propertyeditor;
+            mainWindow.timelineXaml.IsEnabled
+                = mainWindow.animationexplorer.IsEnabled
                 = propertyEditor.IsEnabled
                 = toolbar.IsEnabled
                 = true;
-            pOR.scene.Opacity = 1;
-            pOR.SetScene("S_Unselected.png", true);
+            mainWindow.scene.Opacity = 1;
+            mainWindow.SetScene("S_Unselected.png", true);
         }
 
         private void click_TransitionType(object sender, RoutedEventArgs e)
@@ -713,13 +711,13 @@ namespace Prototype.Components.Animator
             {
                 // Alt+wheel moves the cursor by whole steps, one per 120 notch, clamped to the
                 // cursor's range. Without Alt the same wheel zooms in zoom_Timeline.
-                var delta = TimeCursor.Ticks.Last() + (e.Delta / 120);
-                if (delta < TimeCursor.Minimum)
+                var value = TimeCursor.Ticks.Last() + (e.Delta / Mouse.MouseWheelDeltaForOneLine);
+                if (value < TimeCursor.Minimum)
                     TimeCursor.Ticks.Add(TimeCursor.Minimum);
-                else if (delta > TimeCursor.Maximum)
+                else if (value > TimeCursor.Maximum)
                     TimeCursor.Ticks.Add(TimeCursor.Maximum);
                 else
-                    TimeCursor.Ticks.Add(delta);
+                    TimeCursor.Ticks.Add(value);
                 SetTimelineCursor();
             }
         }
@@ -735,25 +733,25 @@ namespace Prototype.Components.Animator
         private void down_TimelineOrTimecursor(object sender, MouseEventArgs e)
         {
             var animatorBar = sender as Grid;
-            AnimatorBar animatorBarTopTickBar = animatorBar.Children.Cast<UIElement>().ToList()[0] as AnimatorBar;
-            TimeCursor cursorTopTickBar = animatorBar.Children.Cast<UIElement>().ToList()[1] as TimeCursor;
+            AnimatorBar bar = animatorBar.Children[0] as AnimatorBar;
+            TimeCursor timeCursor = animatorBar.Children[1] as TimeCursor;
 
             offset = e.GetPosition(AnimatorBar);
             // Counts tick intervals: range 0–20 with frequency 1 gives 20/1 + 1 = 21, and the zero
             // remainder brings it back to 20. Range 0–20.5 keeps 21.
-            var ticks = (int)((cursorTopTickBar.Maximum - cursorTopTickBar.Minimum) / cursorTopTickBar.TickFrequency) + 1;
-            if ((cursorTopTickBar.Maximum - cursorTopTickBar.Minimum) % cursorTopTickBar.TickFrequency == 0)
+            var ticks = (int)((timeCursor.Maximum - timeCursor.Minimum) / timeCursor.TickFrequency) + 1;
+            if ((timeCursor.Maximum - timeCursor.Minimum) % timeCursor.TickFrequency == 0)
                 ticks--;
 
             // Pixel distance of the cursor from the press point: 540 px over 20 intervals is 27 px
             // per unit, so a cursor at tick 4 sits at 108 px. A press within 3 px of it drags the
             // cursor; any other press pans the range.
-            var cursorActualPosition = animatorBar.ActualWidth / ticks * (cursorTopTickBar.Ticks.Last() - cursorTopTickBar.Minimum) - offset.X;
+            var cursorDistance = animatorBar.ActualWidth / ticks * (timeCursor.Ticks.Last() - timeCursor.Minimum) - offset.X;
 
-            if (cursorActualPosition < 3 && cursorActualPosition > -3)
-                cursor = cursorTopTickBar;
+            if (cursorDistance < 3 && cursorDistance > -3)
+                cursor = timeCursor;
             else
-                drag = animatorBarTopTickBar;
+                drag = bar;
 
             // Capture keeps move and up events coming to this bar when the pointer leaves it
             // mid-drag.
@@ -766,14 +764,14 @@ namespace Prototype.Components.Animator
             if (drag != null)
             {
                 var changed = false;
-                var curMin = drag.Maximum - drag.Minimum;
+                var span = drag.Maximum - drag.Minimum;
                 Point pos = e.GetPosition(sender as IInputElement);
                 // Dragging right shifts the range to earlier times, so the content follows the
                 // pointer. This is only allowed while Minimum is still above start.
                 if (pos.X > offset.X && drag.Minimum > Double.Parse(startfield.Text))
                 {
                     var distance = pos.X - offset.X;
-                    var value = Math.Round((curMin / animatorBar.ActualWidth) * distance);
+                    var value = Math.Round((span / animatorBar.ActualWidth) * distance);
                     drag.Minimum = drag.Minimum - value;
                     drag.Maximum = drag.Maximum - value;
                     if (drag.Minimum < Double.Parse(startfield.Text))
@@ -786,7 +784,7 @@ namespace Prototype.Components.Animator
                 else if (pos.X < offset.X && drag.Maximum < Double.Parse(endfield.Text))
                 {
                     var distance = offset.X - pos.X;
-                    var value = Math.Round((curMin / animatorBar.ActualWidth) * distance);
+                    var value = Math.Round((span / animatorBar.ActualWidth) * distance);
                     drag.Minimum = drag.Minimum + value;
                     drag.Maximum = drag.Maximum + value;
                     if (drag.Maximum > Double.Parse(endfield.Text))
@@ -798,19 +796,19 @@ namespace Prototype.Components.Animator
                 }
                 if (changed)
                 {
-                    KeyframeEditor keyframeEdit = KeyframeEditor.Children.Cast<UIElement>().ToList()[0] as KeyframeEditor;
-                    keyframeEdit.Minimum = drag.Minimum;
-                    keyframeEdit.Maximum = drag.Maximum;
+                    KeyframeEditor keyframeEditor = KeyframeEditor.Children[0] as KeyframeEditor;
+                    keyframeEditor.Minimum = drag.Minimum;
+                    keyframeEditor.Maximum = drag.Maximum;
                     // This local cursor shadows the field, so the drag-mode field keeps its value.
-                    TimeCursor cursor = AnimatorBar.Children.Cast<UIElement>().ToList()[1] as TimeCursor;
+                    TimeCursor cursor = AnimatorBar.Children[1] as TimeCursor;
                     cursor.Minimum = drag.Minimum;
                     cursor.Maximum = drag.Maximum;
                     for (int i = 1; i < KeyframeEditor.Children.Count; i++)
                     {
-                        Grid keyframes = KeyframeEditor.Children.Cast<UIElement>().ToList()[i] as Grid;
-                        StackPanel keyframeView = keyframes.Children.Cast<UIElement>().First() as StackPanel;
+                        Grid keyframeGrid = KeyframeEditor.Children[i] as Grid;
+                        StackPanel keyframePoints = keyframeGrid.Children[0] as StackPanel;
 
-                        foreach (KeyframePoint k in keyframeView.Children)
+                        foreach (KeyframePoint k in keyframePoints.Children)
                         {
                             k.Minimum = drag.Minimum;
                             k.Maximum = drag.Maximum;
