@@ -12,8 +12,8 @@ namespace Prototype.Components.Animator
         protected override void OnRender(DrawingContext dc) // tick bar가 그려질 때 호출
         {
             Brush fillBrush = Fill;
-            Brush fillBrushWhite = new SolidColorBrush(System.Windows.Media.Colors.Black);
-            Pen luePen = new Pen(fillBrushWhite, 8);
+            Brush rimBrush = new SolidColorBrush(Colors.Black);
+            Pen rimPen = new Pen(rimBrush, 8);
             Pen drawingPen = new Pen(fillBrush, 6);
             Size actualSize = new Size(ActualWidth, ActualHeight);
 
@@ -27,7 +27,7 @@ namespace Prototype.Components.Animator
 
             // Rows are 25 px apart; e.g. KeyOrder 2 puts the dot at y 60. The 8 px black stroke
             // under the 6 px Fill stroke leaves a black rim.
-            dc.DrawEllipse(null, luePen, new Point(offset * tickIndex, Offset + KeyOrder * 25), 1, 1);
+            dc.DrawEllipse(null, rimPen, new Point(offset * tickIndex, Offset + KeyOrder * 25), 1, 1);
             dc.DrawEllipse(null, drawingPen, new Point(offset * tickIndex, Offset + KeyOrder * 25), 1, 1);
         }
     }

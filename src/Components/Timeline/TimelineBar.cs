@@ -20,38 +20,38 @@ namespace Prototype.Components.Timeline
             var _actualSize = new Size(ActualWidth, ActualHeight);
             // For example, range 0..60 with TickFrequency 1 gives 61, reduced to 60. The loop runs
             // i from 0 to 60 inclusive, so there are 61 ticks and the last sits at x = Width.
-            int _maxiTicksNumber = (int)((Maximum - Minimum) / TickFrequency) + 1;
+            int _tickCount = (int)((Maximum - Minimum) / TickFrequency) + 1;
             //若最后一项不满一个区间时，总数即为理论值
             if((Maximum - Minimum) % TickFrequency == 0)
             {
-                _maxiTicksNumber--;
+                _tickCount--;
             }
             //区间数等份平分整个控件区域，平均值量纲为1
             double _offset = _actualSize.Width * TickFrequency / ((Maximum - Minimum));
-            string _units = string.Empty;
-            for (int i = 0; i <= _maxiTicksNumber; i++)//Minimum起始值
+            string _label = string.Empty;
+            for (int i = 0; i <= _tickCount; i++)//Minimum起始值
             {
                 // Convert.ToInt32 rounds to the nearest integer, and the tick classes below test
                 // this rounded value.
-                int _unitsForLoop = System.Convert.ToInt32(Minimum + TickFrequency * i);
+                int _tickValue = System.Convert.ToInt32(Minimum + TickFrequency * i);
                 // Only multiples of 5 get a label. Other values get a 4-px tick (y 46..50) and no
                 // label.
-                if(_unitsForLoop % 5 == 0)
+                if(_tickValue % 5 == 0)
                 {
-                    _units = System.Convert.ToString(_unitsForLoop, 10);
-                    if(_unitsForLoop % 10 == 0)
+                    _label = System.Convert.ToString(_tickValue, 10);
+                    if(_tickValue % 10 == 0)
                     {
                         // Multiples of 10 get a 16-px tick. The two branches differ only in label
                         // size: 14 for multiples of 60, 8 otherwise.
-                        if(_unitsForLoop % 60 ==0)
+                        if(_tickValue % 60 ==0)
                         {
                             dc.DrawLine(_pen, new Point(_offset * i, 34), new Point(_offset * i, 50));
-                            _formattedText = new FormattedText(_units, CultureInfo.GetCultureInfo("en-us"), FlowDirection.LeftToRight, new Typeface("Verdana"), 14, _fillBrush);
+                            _formattedText = new FormattedText(_label, CultureInfo.GetCultureInfo("en-us"), FlowDirection.LeftToRight, new Typeface("Verdana"), 14, _fillBrush);
                         }
                         else
                         {
                             dc.DrawLine(_pen, new Point(_offset * i, 34), new Point(_offset * i, 50));
-                            _formattedText = new FormattedText(_units, CultureInfo.GetCultureInfo("en-us"), FlowDirection.LeftToRight, new Typeface("Verdana"), 8, _fillBrush);
+                            _formattedText = new FormattedText(_label, CultureInfo.GetCultureInfo("en-us"), FlowDirection.LeftToRight, new Typeface("Verdana"), 8, _fillBrush);
                         }
                     }
                     else
@@ -59,9 +59,9 @@ namespace Prototype.Components.Timeline
                         dc.DrawLine(_pen, new Point(_offset * i, 40), new Point(_offset * i, 50));
                         // Multiples of 5 that are not multiples of 10 get a 10-px tick. Their
                         // labels are dropped when the ruler has more than 40 intervals.
-                        if(_maxiTicksNumber <= 40)
+                        if(_tickCount <= 40)
                         {
-                            _formattedText = new FormattedText(_units, CultureInfo.GetCultureInfo("en-us"), FlowDirection.LeftToRight, new Typeface("Verdana"), 8, _fillBrush);//根据像素计算区间数量，区间数量几乎是标尺刻度文字与刻度的一一对应关系
+                            _formattedText = new FormattedText(_label, CultureInfo.GetCultureInfo("en-us"), FlowDirection.LeftToRight, new Typeface("Verdana"), 8, _fillBrush);//根据像素计算区间数量，区间数量几乎是标尺刻度文字与刻度的一一对应关系
                         }
                         else
                         {

@@ -42,31 +42,25 @@ namespace Prototype.Components.Timeline
             Pen _backgroundPen = new Pen(_backgroundBrush, 20);
             Pen _pen = new Pen(_fillBrush, 20);
             var _actualSize = new Size(ActualWidth, ActualHeight);
-            int _maxiTicksNumber = (int)((Maximum - Minimum) / TickFrequency) + 1;
-            //若最后一项不满一个区间时，总数即为理论值
-            if ((Maximum - Minimum) % TickFrequency == 0)
-            {
-                _maxiTicksNumber--;
-            }
             // Pixels per unit, the units of the start and Duration.
             double _offset = _actualSize.Width / ((Maximum - Minimum));
-            double _locate = (double)(Ticks[Ticks.Count - 1]);
+            double _start = Ticks[Ticks.Count - 1];
             // The cast truncates a fractional start, so 5.7 becomes 5. Then x is _offset times
             // this: width 600 and range 0..60 give _offset 10, so a start of 5 lands at x 50.
-            int _realEndLocate = (int)(_locate - Minimum);
-            if(_locate >= Minimum)
+            int _tickIndex = (int)(_start - Minimum);
+            if(_start >= Minimum)
             {
                 // Five segments, in this order: a 2-px black cap, the body between the trimmed
                 // parts, the trimmed end, the trimmed start, and a 2-px black cap. The ±2 keeps
                 // the body clear of the caps.
-                dc.DrawLine(_pen, new Point(_offset * _realEndLocate, Offset ), new Point(_offset * _realEndLocate + 2, Offset));
-                dc.DrawLine(_backgroundPen, new Point(_offset * _realEndLocate +_offset * TrimmStart + 2, Offset), new Point(_offset * _realEndLocate + _offset * (Duration - TrimmEnd) - 2 , Offset));
+                dc.DrawLine(_pen, new Point(_offset * _tickIndex, Offset ), new Point(_offset * _tickIndex + 2, Offset));
+                dc.DrawLine(_backgroundPen, new Point(_offset * _tickIndex +_offset * TrimmStart + 2, Offset), new Point(_offset * _tickIndex + _offset * (Duration - TrimmEnd) - 2 , Offset));
                 // With TrimmEnd 0 both points coincide, and the pen's default flat caps leave
                 // nothing visible. The trimmed-start segment below behaves the same way with
                 // TrimmStart 0.
-                dc.DrawLine(_overlappingPen, new Point(_offset * _realEndLocate + _offset * (Duration - TrimmEnd) - 2, Offset), new Point(_offset * _realEndLocate + _offset * Duration - 2, Offset));
-                dc.DrawLine(_overlappingPen, new Point(_offset * _realEndLocate + 2, Offset), new Point(_offset * _realEndLocate + _offset * TrimmStart + 2, Offset));
-                dc.DrawLine(_pen, new Point(_offset * _realEndLocate + _offset * Duration - 2, Offset), new Point(_offset * _realEndLocate + _offset * Duration, Offset));
+                dc.DrawLine(_overlappingPen, new Point(_offset * _tickIndex + _offset * (Duration - TrimmEnd) - 2, Offset), new Point(_offset * _tickIndex + _offset * Duration - 2, Offset));
+                dc.DrawLine(_overlappingPen, new Point(_offset * _tickIndex + 2, Offset), new Point(_offset * _tickIndex + _offset * TrimmStart + 2, Offset));
+                dc.DrawLine(_pen, new Point(_offset * _tickIndex + _offset * Duration - 2, Offset), new Point(_offset * _tickIndex + _offset * Duration, Offset));
                 //绘制标题
 
                 int _fontSize = 12;
@@ -77,39 +71,39 @@ namespace Prototype.Components.Timeline
                     _fontSize, _fillBrush);
                 // Centres the glyph on the bar by shifting it left 6 px, about half of a 12-px
                 // glyph, and up by half the font size.
-                dc.DrawText(_formattedText, new Point(_offset * _realEndLocate + _offset * Duration / 2  - 6, Offset - _fontSize /2));//绘制文本
+                dc.DrawText(_formattedText, new Point(_offset * _tickIndex + _offset * Duration / 2  - 6, Offset - _fontSize /2));//绘制文本
 
                 //绘制图标
-                PathFigure _triangle1 = new PathFigure
+                PathFigure _triangle = new PathFigure
                 {
-                    StartPoint = new Point(_offset * _realEndLocate, Offset -10),
+                    StartPoint = new Point(_offset * _tickIndex, Offset -10),
                     IsClosed = true
                 };
                 // Left handle: a right triangle 7 px wide and 7 px tall, standing on the bar's top
                 // edge at Offset-10.
-                LineSegment[] _lineSegment_1 = new LineSegment[]
+                LineSegment[] _lineSegments = new LineSegment[]
                 {
-                    new LineSegment( new Point(_offset * _realEndLocate, Offset - 17), true ),
-                    new LineSegment( new Point(_offset * _realEndLocate + 7, Offset - 10 ), true )
+                    new LineSegment( new Point(_offset * _tickIndex, Offset - 17), true ),
+                    new LineSegment( new Point(_offset * _tickIndex + 7, Offset - 10 ), true )
                 };
-                _triangle1.Segments = new PathSegmentCollection(_lineSegment_1);
-                PathGeometry _path1 = new PathGeometry(new PathFigure[] { _triangle1 });
-                dc.DrawGeometry(Brushes.Black, null, _path1);//绘制实心三角
+                _triangle.Segments = new PathSegmentCollection(_lineSegments);
+                PathGeometry _path = new PathGeometry(new PathFigure[] { _triangle });
+                dc.DrawGeometry(Brushes.Black, null, _path);//绘制实心三角
 
-                _triangle1 = new PathFigure
+                _triangle = new PathFigure
                 {
-                    StartPoint = new Point(_offset * _realEndLocate + _offset * Duration - 7, Offset - 10),
+                    StartPoint = new Point(_offset * _tickIndex + _offset * Duration - 7, Offset - 10),
                     IsClosed = true
                 };
                 // Mirror of the left handle, with its upright edge at the bar's right end.
-                _lineSegment_1 = new LineSegment[]
+                _lineSegments = new LineSegment[]
                 {
-                    new LineSegment( new Point(_offset * _realEndLocate + _offset * Duration, Offset - 17), true ),
-                    new LineSegment( new Point(_offset * _realEndLocate + _offset * Duration, Offset -10 ), true )
+                    new LineSegment( new Point(_offset * _tickIndex + _offset * Duration, Offset - 17), true ),
+                    new LineSegment( new Point(_offset * _tickIndex + _offset * Duration, Offset -10 ), true )
                 };
-                _triangle1.Segments = new PathSegmentCollection(_lineSegment_1);
-                _path1 = new PathGeometry(new PathFigure[] { _triangle1 });
-                dc.DrawGeometry(Brushes.Black, null, _path1);//绘制实心三角
+                _triangle.Segments = new PathSegmentCollection(_lineSegments);
+                _path = new PathGeometry(new PathFigure[] { _triangle });
+                dc.DrawGeometry(Brushes.Black, null, _path);//绘制实心三角
 
             }
             else
@@ -118,11 +112,11 @@ namespace Prototype.Components.Timeline
                 // Minimum, clipped at x 0, and without the left cap, left handle or trim shading.
                 // For example, Minimum 10, start 5 and Duration 10 put the visible end at 5 *
                 // _offset.
-                if ((double)(_locate + Duration) > Minimum)
+                if (_start + Duration > Minimum)
                 {
-                    dc.DrawLine(_backgroundPen, new Point(0, Offset), new Point((_locate + Duration - Minimum) * _offset - 2, Offset));
-                    dc.DrawLine(_pen, new Point((_locate + Duration - Minimum) * _offset - 2, Offset), new Point((_locate + Duration - Minimum) * _offset, Offset));
-                    double _baseOffset = (double)((_locate + Duration - Minimum) * _offset);
+                    dc.DrawLine(_backgroundPen, new Point(0, Offset), new Point((_start + Duration - Minimum) * _offset - 2, Offset));
+                    dc.DrawLine(_pen, new Point((_start + Duration - Minimum) * _offset - 2, Offset), new Point((_start + Duration - Minimum) * _offset, Offset));
+                    double _baseOffset = (_start + Duration - Minimum) * _offset;
                     // The icon is drawn only when the visible part is wider than 15 px, and it is
                     // then centred on that part.
                     if (_baseOffset > 15)
@@ -136,19 +130,19 @@ namespace Prototype.Components.Timeline
                         dc.DrawText(_formattedText, new Point(_baseOffset / 2 - 6, Offset - _fontSize / 2));//绘制文本
                     }
                     //绘制实心三角
-                    PathFigure _triangle1 = new PathFigure
+                    PathFigure _triangle = new PathFigure
                     {
-                        StartPoint = new Point((_locate + Duration - Minimum) * _offset - 7, Offset - 10),
+                        StartPoint = new Point((_start + Duration - Minimum) * _offset - 7, Offset - 10),
                         IsClosed = true
                     };
-                    LineSegment[] _lineSegment_1 = new LineSegment[]
+                    LineSegment[] _lineSegments = new LineSegment[]
                         {
-                            new LineSegment( new Point((_locate + Duration - Minimum) * _offset, Offset - 17), true),
-                            new LineSegment( new Point((_locate + Duration - Minimum) * _offset, Offset -10 ) , true),
+                            new LineSegment( new Point((_start + Duration - Minimum) * _offset, Offset - 17), true),
+                            new LineSegment( new Point((_start + Duration - Minimum) * _offset, Offset -10 ) , true),
                         };
-                    _triangle1.Segments = new PathSegmentCollection(_lineSegment_1);
-                    PathGeometry _path1 = new PathGeometry(new PathFigure[] { _triangle1 });
-                    dc.DrawGeometry(Brushes.Black, null, _path1);//绘制实心三角
+                    _triangle.Segments = new PathSegmentCollection(_lineSegments);
+                    PathGeometry _path = new PathGeometry(new PathFigure[] { _triangle });
+                    dc.DrawGeometry(Brushes.Black, null, _path);//绘制实心三角
                 }
             }
         }

@@ -28,7 +28,7 @@ namespace Prototype.Components.Timeline
             }
 
             // Pixels per tick, e.g. width 500 over a range of 100 at frequency 1 gives 5.
-            double dpiScaling = size.Width * TickFrequency / (Maximum - Minimum);
+            double offset = size.Width * TickFrequency / (Maximum - Minimum);
 
             for (int i = 0; i <= tickCount; i++)
             {
@@ -36,9 +36,9 @@ namespace Prototype.Components.Timeline
                 if (frame % 5 == 0)
                 {
                     if (frame % 10 == 0)
-                        dc.DrawLine(majorTickPen, new Point(dpiScaling * i, 250), new Point(dpiScaling * i, 0));
+                        dc.DrawLine(majorTickPen, new Point(offset * i, 250), new Point(offset * i, 0));
                     else
-                        dc.DrawLine(minorTickPen, new Point(dpiScaling * i, 250), new Point(dpiScaling * i, 0));
+                        dc.DrawLine(minorTickPen, new Point(offset * i, 250), new Point(offset * i, 0));
                 }
             }
         }
