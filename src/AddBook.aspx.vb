@@ -14,8 +14,7 @@ Public Class AddBook
     Protected Sub Btn_add_Click(sender As Object, e As EventArgs) Handles Btn_add.Click
 
 
-        Dim gu As Guid = Guid.NewGuid()
-        Dim newFileName As String = gu.ToString() & ".jpg"
+        Dim newFileName As String = Guid.NewGuid().ToString() & ".jpg"
 
         If f_picture.HasFile Then
 

@@ -61,28 +61,28 @@ Public Class Details
                 End If
 
             Next
-            Dim tagA As String()
+            Dim newTags As String()
             If TextBox1.Text = "" Then
                 'do nothing
             Else
-                tagA = TextBox1.Text.Split(",")
-                For Each tags As String In tagA
-                    Dim cmdstring2 As String = "INSERT INTO BookTag(Tag) Values (@f1)"
-                    Dim cmdstring3 As OleDbCommand = New OleDbCommand(cmdstring2, dbconn)
-                    cmdstring3.CommandType = Data.CommandType.Text
-                    cmdstring3.Parameters.AddWithValue("@f1", tags)
-                    cmdstring3.ExecuteNonQuery()
+                newTags = TextBox1.Text.Split(",")
+                For Each tag As String In newTags
+                    Dim tagCmdString As String = "INSERT INTO BookTag(Tag) Values (@f1)"
+                    Dim tagCommand As OleDbCommand = New OleDbCommand(tagCmdString, dbconn)
+                    tagCommand.CommandType = Data.CommandType.Text
+                    tagCommand.Parameters.AddWithValue("@f1", tag)
+                    tagCommand.ExecuteNonQuery()
 
-                    Dim cmdstring6 As OleDbCommand = New OleDbCommand("Select Top 1 ID from bookTag ORDER BY ID Desc", dbconn)
-                    Dim reader As OleDbDataReader = cmdstring6.ExecuteReader()
+                    Dim lastTagCommand As OleDbCommand = New OleDbCommand("Select Top 1 ID from bookTag ORDER BY ID Desc", dbconn)
+                    Dim reader As OleDbDataReader = lastTagCommand.ExecuteReader()
                     reader.Read()
                     Dim TagId = reader.GetValue(0)
                     reader.Close()
-                    Dim cmdstring4 As OleDbCommand = New OleDbCommand(cmdstring, dbconn)
-                    cmdstring4.CommandType = Data.CommandType.Text
-                    cmdstring4.Parameters.AddWithValue("@f1", Request.Params("ID"))
-                    cmdstring4.Parameters.AddWithValue("@f2", TagId)
-                    cmdstring4.ExecuteNonQuery()
+                    Dim junctionCommand As OleDbCommand = New OleDbCommand(cmdstring, dbconn)
+                    junctionCommand.CommandType = Data.CommandType.Text
+                    junctionCommand.Parameters.AddWithValue("@f1", Request.Params("ID"))
+                    junctionCommand.Parameters.AddWithValue("@f2", TagId)
+                    junctionCommand.ExecuteNonQuery()
                 Next
             End If
         Finally
