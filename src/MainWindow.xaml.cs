@@ -81,7 +81,7 @@ namespace Prototype
                 // sphere gets the axes image and the cube's selection is kept.
                 case "Sphere":
                     {
-                        //<DEV_INFO> other transforms mode
+                        // other transforms mode
                         if (animator.axisselection.Visibility.Equals(Visibility.Visible) ||
                             propertyEditor.otherTranslation.IsChecked.Value ||
                             propertyEditor.otherRotation.IsChecked.Value)
@@ -184,7 +184,7 @@ namespace Prototype
             // cube
             if (position.X > 246 && position.X < 572 && position.Y > 86 && position.Y < 406)
             {
-                //<DEV_INFO> other transforms mode
+                // other transforms mode
                 if (!animator.axisselection.Visibility.Equals(Visibility.Visible) &&
                     !propertyEditor.otherTranslation.IsChecked.Value &&
                     !propertyEditor.otherRotation.IsChecked.Value)
