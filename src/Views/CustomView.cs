@@ -17,9 +17,7 @@ namespace Prototype.Views
             _postView = new PostView(post);
             _postView.Update(post);
 
-            var s = new StackLayout {Children = {_postView}};
-
-            Content = s;
+            Content = new StackLayout {Children = {_postView}};
         }
 
         /// <summary>
