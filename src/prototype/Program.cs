@@ -56,7 +56,7 @@ namespace prototype
                 }
 
                 // aTotal is always 3 here, so it never divides by zero; 2 of 3 checks gives 66.67.
-                double correctness = ( double )aCorrect / ( double )aTotal * 100;
+                double correctness = ( double )aCorrect / aTotal * 100;
                 // The "#.00" format prints 0 as ".00".
                 Console.WriteLine( "{0:#.00}% of correctness.", correctness );
                 Console.ReadKey();
